@@ -16,7 +16,7 @@ Partial Public Class PSSManagerCom
 
     Private CC(10) As String
     Private CI(10) As String
-    Private InputData As New PSSManager.Inputs_Manager
+    Private InputData As New Inputs_Manager
     Dim objPerf As New PerfdllNet.clsPerfdll
     Dim InjPress As Double
     Dim SatEconomizerTemp As Double

@@ -117,7 +117,6 @@ Public NotInheritable Class clsDataAccessLayer
         Catch eX As Exception
         Finally
             cmdoledbCommand.Dispose()
-            trnTransaction.Dispose()
         End Try
     End Function
 

@@ -1,0 +1,19 @@
+Public Class UnitConversionTests
+    <Fact>
+    Public Sub ConvertsCelsiusToFahrenheit()
+        Assert.Equal(98.6, UnitConversion.UnitConvert(37, UConversion.Celcius_To_Fahrenheit, 1))
+    End Sub
+
+    <Fact>
+    Public Sub ShiftsAbsoluteScalesByTheirOffsets()
+        Assert.Equal(212, UnitConversion.UnitConvert(373.15, UConversion.K_To_F, 2))
+        Assert.Equal(491.67, UnitConversion.UnitConvert(0, UConversion.Celcius_To_Rankine, 2))
+        Assert.Equal(-273.15, UnitConversion.UnitConvert(0, UConversion.Kelvin_To_Celcius, 2))
+    End Sub
+
+    <Fact>
+    Public Sub RoundsToTheDecimalPlaces()
+        Assert.Equal(14.5, UnitConversion.UnitConvert(1, UConversion.Bar_To_Psi, 2))
+        Assert.Equal(15, UnitConversion.UnitConvert(1, UConversion.Bar_To_Psi, 0))
+    End Sub
+End Class

@@ -675,7 +675,7 @@ Partial Public Class PSSManagerCom
 
                 'CALL CDT
                 If CBool(InputData.EVIFlag) Then
-                    If Setting.ToLower = "const sc" And EconSC_LiqTemp = 0 Then
+                    If EconSettings.ToLower = "const sc" And EconSC_LiqTemp = 0 Then
                         UChipDischarge = "NA"
                     Else
                         ' EVI discharge temperature also takes the economizer temperature,

@@ -31,6 +31,7 @@ Public Class RatingTests
         Dim mid() As String = Rate("ZF18KVE-TFD", "R-407C", 120, 20, injection:="vi", midPoint:=True)
         Assert.True(CDbl(mid(8)) > CDbl(dew(8)))
         Assert.True(CDbl(mid(20)) > CDbl(dew(20)))
+        Assert.Equal("NA", Com.GetData_KW("k", "ZF18KVE-TFD", "R-407C", "460", 60, 120, 20, 0, "Default", 65, 10, "vi", False, "Const subcool", 0).Split("|"c)(23))
     End Sub
 
     <Fact>
@@ -59,6 +60,7 @@ Public Class RatingTests
     <Fact>
     Public Sub RefusesPointsOutsideTheEnvelopeOrWithoutSuperheat()
         Assert.StartsWith("Your Conditions Are Outside Operating Envelope", Rate("ZS21KAE-TFD", "R-404A", 160, 20)(0))
+        Assert.StartsWith("Your Conditions Are Outside Operating Envelope", Rate("ZH38K4E-TFD", "R-410A", 160, 30, "Return gas")(0))
         Assert.Equal("Compressor superheat too low", Rate("ZS21KAE-TFD", "R-404A", 120, 20, "Superheat", 0)(0))
         Assert.Equal("Compressor superheat too low.", Rate("ZH38K4E-TFD", "R-410A", 120, 30, "Return gas", 30)(0))
         Assert.Equal("Compressor superheat too low", Rate("ZF18KVE-TFD", "R-407C", 120, 20, "Return gas", 20, "vi")(0))

@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' Does what a macro does with the library: makes one PSSManagerCom and one PSSManager and reaches
 ''' UnitConversion, then for each line of standard input, "method,argument,argument,…", calls that

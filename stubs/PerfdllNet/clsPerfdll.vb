@@ -285,8 +285,8 @@ Public Class clsPerfdll
     ''' liquid: the polynomials, with capacity and mass flow moved from the rated return gas and
     ''' subcooling by the vapour density ratio and the enthalpy-difference ratio.
     ''' </summary>
-    Private Function Rate(ByVal Te As Double, ByVal Tc As Double, ByVal refrigerant As String, ByVal RG As Double, ByVal liquid As Double, ByVal SC_File As Double, ByVal RG_File As Double, ByVal SH_File As Double, ByVal ConstSuperHeat As String, ByVal capacity As String, ByVal power As String, ByVal current As String, ByVal massFlow As String) As Double()
-        Dim Pe As Double = P_Dew_(refrigerant, Te)
+    Private Function Rate(ByVal Te As Double, ByVal Tc As Double, ByVal RG As Double, ByVal liquid As Double, ByVal SC_File As Double, ByVal RG_File As Double, ByVal SH_File As Double, ByVal ConstSuperHeat As String, ByVal capacity As String, ByVal power As String, ByVal current As String, ByVal massFlow As String) As Double()
+        Dim Pe As Double = P_Dew_("", Te)
         Dim ratedRG As Double = RatedReturnGas(Te, RG_File, SH_File, ConstSuperHeat)
         Dim density As Double = (ratedRG + Rankine) / (RG + Rankine)
         Dim ratedLiquid As Double = LiquidTemp(Tc, Te, SC_File, "")
@@ -316,7 +316,7 @@ Public Class clsPerfdll
         Dim reason As String = Refusal(Te, Tc, RG, envelope)
         If reason <> "" Then Return Line(Te, Tc, 0, 0, 0, 0, 0, 0, RG, 0, reason, 0)
         Dim liquid As Double = LiquidTemp(Tc, Te, subcooling, refrigerant)
-        Dim r() As Double = Rate(Te, Tc, "", RG, liquid, SC_File, RG_File, SH_File, ConstSuperHeat, capacityCoeff, powerCoeff, currentCoeff, massFlowCoeff)
+        Dim r() As Double = Rate(Te, Tc, RG, liquid, SC_File, RG_File, SH_File, ConstSuperHeat, capacityCoeff, powerCoeff, currentCoeff, massFlowCoeff)
         Dim message As String = If(InPolygon(restriction, Te, Tc, False), restrictionNotes, "")
         Return Line(Te, Tc, r(0), r(1), r(2), r(3), r(0) / r(1), (r(0) + 3.413 * r(1)) / r(0), RG, liquid, message, DischargeTemp(Tc, E_tp(RG, P_Dew_("", Te), ""), r(3), r(1)))
     End Function
@@ -355,7 +355,7 @@ Public Class clsPerfdll
         End Select
         subcooling = Math.Max(subcooling, 0)
         Dim liquid As Double = condenserLiquid - subcooling
-        Dim r() As Double = Rate(Te, Tc, "", RG, liquid, SC_File, RG_File, SH_File, ConstSuperHeat, capacityCoeff, powerCoeff, currentCoeff, massFlowCoeff)
+        Dim r() As Double = Rate(Te, Tc, RG, liquid, SC_File, RG_File, SH_File, ConstSuperHeat, capacityCoeff, powerCoeff, currentCoeff, massFlowCoeff)
         ' The injected flow takes up, from economizer saturation to its superheat, what the liquid gives off.
         Dim injectionEnthalpy As Double = E_tp(SIT + economizerSuperheat, Pinj, "")
         Dim injectionFlow As Double = r(3) * (Enthalpy_L_("", condenserLiquid) - Enthalpy_L_("", liquid)) / (injectionEnthalpy - Enthalpy_L_("", condenserLiquid))

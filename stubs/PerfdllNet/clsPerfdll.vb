@@ -281,17 +281,18 @@ Public Class clsPerfdll
     End Function
 
     ''' <summary>
-    ''' Capacity, power, current and mass flow at Te, Tc, return gas RG and liquid temperature
-    ''' liquid: the polynomials, with capacity and mass flow moved from the rated return gas and
-    ''' subcooling by the vapour density ratio and the enthalpy-difference ratio.
+    ''' Capacity, power, current, mass flow and suction enthalpy at Te, Tc, return gas RG and liquid
+    ''' temperature liquid: the polynomials, with capacity and mass flow moved from the rated return
+    ''' gas and subcooling by the vapour density ratio and the enthalpy-difference ratio.
     ''' </summary>
     Private Function Rate(ByVal Te As Double, ByVal Tc As Double, ByVal RG As Double, ByVal liquid As Double, ByVal SC_File As Double, ByVal RG_File As Double, ByVal SH_File As Double, ByVal ConstSuperHeat As String, ByVal capacity As String, ByVal power As String, ByVal current As String, ByVal massFlow As String) As Double()
         Dim Pe As Double = P_Dew_("", Te)
         Dim ratedRG As Double = RatedReturnGas(Te, RG_File, SH_File, ConstSuperHeat)
         Dim density As Double = (ratedRG + Rankine) / (RG + Rankine)
         Dim ratedLiquid As Double = LiquidTemp(Tc, Te, SC_File, "")
-        Dim enthalpyRatio As Double = (E_tp(RG, Pe, "") - Enthalpy_L_("", liquid)) / (E_tp(ratedRG, Pe, "") - Enthalpy_L_("", ratedLiquid))
-        Return {Poly(capacity, Te, Tc) * density * enthalpyRatio, Poly(power, Te, Tc), Poly(current, Te, Tc), Poly(massFlow, Te, Tc) * density}
+        Dim suction As Double = E_tp(RG, Pe, "")
+        Dim enthalpyRatio As Double = (suction - Enthalpy_L_("", liquid)) / (E_tp(ratedRG, Pe, "") - Enthalpy_L_("", ratedLiquid))
+        Return {Poly(capacity, Te, Tc) * density * enthalpyRatio, Poly(power, Te, Tc), Poly(current, Te, Tc), Poly(massFlow, Te, Tc) * density, suction}
     End Function
 
     ''' <summary>
@@ -318,7 +319,7 @@ Public Class clsPerfdll
         Dim liquid As Double = LiquidTemp(Tc, Te, subcooling, refrigerant)
         Dim r() As Double = Rate(Te, Tc, RG, liquid, SC_File, RG_File, SH_File, ConstSuperHeat, capacityCoeff, powerCoeff, currentCoeff, massFlowCoeff)
         Dim message As String = If(InPolygon(restriction, Te, Tc, False), restrictionNotes, "")
-        Return Line(Te, Tc, r(0), r(1), r(2), r(3), r(0) / r(1), (r(0) + 3.413 * r(1)) / r(0), RG, liquid, message, DischargeTemp(Tc, E_tp(RG, P_Dew_("", Te), ""), r(3), r(1)))
+        Return Line(Te, Tc, r(0), r(1), r(2), r(3), r(0) / r(1), (r(0) + 3.413 * r(1)) / r(0), RG, liquid, message, DischargeTemp(Tc, r(4), r(3), r(1)))
     End Function
 
     ''' <summary>
@@ -359,7 +360,7 @@ Public Class clsPerfdll
         ' The injected flow takes up, from economizer saturation to its superheat, what the liquid gives off.
         Dim injectionEnthalpy As Double = E_tp(SIT + economizerSuperheat, Pinj, "")
         Dim injectionFlow As Double = r(3) * (Enthalpy_L_("", condenserLiquid) - Enthalpy_L_("", liquid)) / (injectionEnthalpy - Enthalpy_L_("", condenserLiquid))
-        Dim mixed As Double = (r(3) * E_tp(RG, P_Dew_("", Te), "") + injectionFlow * injectionEnthalpy) / (r(3) + injectionFlow)
+        Dim mixed As Double = (r(3) * r(4) + injectionFlow * injectionEnthalpy) / (r(3) + injectionFlow)
         Dim message As String = If(InPolygon(restriction, Te, Tc, False), "Conditions inside a restricted area", "")
         Return Line(Te, Tc, r(0), r(1), r(2), r(3), r(0) / r(1), liquid - SIT, RG, liquid, injectionFlow, subcooling, Pinj - 14.696, r(1) * r(3) / (r(3) + injectionFlow),
                     condenserLiquid, economizerSuperheat, subcooling, message, DischargeTemp(Tc, mixed, r(3) + injectionFlow, r(1)), SIT)

@@ -1,9 +1,10 @@
 ''' <summary>
 ''' Starts the selection tool's stand-in from where RunPSS_HP looks on Linux: the first fixed folder
-''' name, and that name followed by "\pss.exe", both plain names in the current folder.
+''' name, read out of src/PSSManager.vb, and that name followed by "\pss.exe", both plain names in
+''' the current folder.
 ''' </summary>
 Public Class RunPSS_HPTests
-    Private Const ToolFolder As String = "C:\Program Files\Emerson Climate Technologies\Product Selection Software\"
+    Private ReadOnly ToolFolder As String = Text.RegularExpressions.Regex.Match(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "PSSManager.vb")), """(C:\\Program Files\\[^""]*)""").Groups(1).Value
     Private ReadOnly CommandFile As String = Path.Combine(AppContext.BaseDirectory, "cmd_HP.txt")
 
     Private Sub RunIn(ByVal folder As String)

@@ -16,4 +16,9 @@ Public Class UnitConversionTests
         Assert.Equal(14.5, UnitConversion.UnitConvert(1, UConversion.Bar_To_Psi, 2))
         Assert.Equal(15, UnitConversion.UnitConvert(1, UConversion.Bar_To_Psi, 0))
     End Sub
+
+    <Fact>
+    Public Sub GivesMinusOneForAnUnlistedConversion()
+        Assert.Equal(-1, UnitConversion.UnitConvert(100, CType(999, UConversion), 2))
+    End Sub
 End Class

@@ -133,8 +133,9 @@ Public Class PSSManager
             Try 'Sometimes they end up with several copys running (may solve crossthreading issues)
                 Dim ActiveProcesses() As Process = Process.GetProcesses()
                 For Each process As Process In ActiveProcesses
-                    ' ToLower makes the name match case-insensitive.
-                    If process.ProcessName.ToLower.StartsWith("pss.exe") Then  'Name really is with the .exe
+                    ' ToLower makes the name match case-insensitive. The name carries no ".exe", but a
+                    ' script's name may, so the extension is dropped before comparing.
+                    If Path.GetFileNameWithoutExtension(process.ProcessName).ToLower = "pss" Then
                         process.Kill()
                     End If
                 Next
@@ -153,6 +154,7 @@ Public Class PSSManager
                     ' If the value is absent this gives Nothing. VB compares Nothing equal to "",
                     ' so the fallback below still runs.
                     installDir = regWow64Key.GetValue("InstallDir")
+                    regWow64Key.Close()
 
                 End If
             Catch ex As Exception

@@ -305,8 +305,8 @@ Partial Public Class PSSManagerCom
                 InputData.ConstRG = Row("rt_ConstRG")
                 InputData.SC_File = Row("rt_Subcool")
                 InputData.SH_File = Row("rt_SuperHeat")
-                ' Falls back to 65 when rt_Ambient is null or rt_ReturnGasTemp is empty text.
-                InputData.RG_File = CDbl(IIf(IsDBNull(Row("rt_Ambient")) = True, 65, IIf(Row("rt_ReturnGasTemp").ToString = "", 65, Row("rt_ReturnGasTemp").ToString)))
+                ' Falls back to 65 when rt_ReturnGasTemp is null or empty text.
+                InputData.RG_File = CDbl(IIf(IsDBNull(Row("rt_ReturnGasTemp")) = True, 65, IIf(Row("rt_ReturnGasTemp").ToString = "", 65, Row("rt_ReturnGasTemp").ToString)))
 
 
                 ' convert RGSH and Setting 
@@ -872,7 +872,7 @@ Partial Public Class PSSManagerCom
                         ' In Auto mode, the temperature difference is result field 7 and total
                         ' subcooling is field 16 plus condenser subcooling, e.g. 8 + 10 = 18.
                         _subcooling = ResultsLines(16) + CondenserSC
-                    ElseIf EconSettings.ToLower.Contains("subcool") Then
+                    ElseIf EconSettings.ToLower = "const sc" Then
                         _tempDiff = ResultsLines(7)
                         _subcooling = EconSC_LiqTemp + CondenserSC
                     Else

@@ -151,7 +151,7 @@ Partial Public Class PSSManagerCom
             strEnvData = "|"
             i = 1
 
-            For Each row As DataRow In _dtEnvelopeRestriction.Select("Template LIKE '" + Replace(Template, "'", "''") + "' and Metric=" & IIf(Metric.ToString() = "True", 1, 0).ToString)
+            For Each row As DataRow In _dtEnvelopeRestriction.Select("Template LIKE '" + Replace(Template, "'", "''") + "' and Metric=" & IIf(Metric.ToString() = "True", 1, 0).ToString, "DataOrder")
                 strEnvData = strEnvData & i.ToString & ";" & row("Te").ToString & ";" & row("Tc").ToString & ";" & row("EnvType").ToString & "|"
                 i = i + 1
             Next

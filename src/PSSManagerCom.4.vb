@@ -160,8 +160,8 @@ Partial Public Class PSSManagerCom
     End Function
 
     ''' <summary>
-    ''' Always uses 95 as the ambient and has no margin check. Metric mass flow is expected in g/s
-    ''' here, not kg/h as in the dual-unit method.
+    ''' Always uses 95 as the ambient and has no margin check. Metric mass flow is expected in kg/h,
+    ''' as in the dual-unit method.
     ''' </summary>
     Private Function CalcDischargeTemp_Hermetic(ByVal strRefrigerant As String, ByVal dblEvapTemp As Double, ByVal dblCondTemp As Double, ByVal dblRG As Double, ByVal dblRefrigerantMassFlowRate As Double, ByVal intPower As Double, Optional ByVal isMetric As Boolean = False) As String
         'VCO - 3924
@@ -173,7 +173,7 @@ Partial Public Class PSSManagerCom
                 dblEvapTemp = UnitConversion.UnitConvert(dblEvapTemp, UConversion.Celcius_To_Fahrenheit, 0)
                 dblCondTemp = UnitConversion.UnitConvert(dblCondTemp, UConversion.Celcius_To_Fahrenheit, 0)
                 dblRG = UnitConversion.UnitConvert(dblRG, UConversion.Celcius_To_Fahrenheit, 0)
-                dblRefrigerantMassFlowRate = UnitConversion.UnitConvert(dblRefrigerantMassFlowRate, UConversion.GS_TO_LBH, 0)
+                dblRefrigerantMassFlowRate = UnitConversion.UnitConvert(dblRefrigerantMassFlowRate, UConversion.KGH_To_LBH, 0)
             End If
             'Entering Temp @ the Compressor (Evap Exit)
             dblEvapPress = Format(objPerf.P_Dew_(strRefrigerant, dblEvapTemp), "0.000")
@@ -370,7 +370,7 @@ Partial Public Class PSSManagerCom
     Private Function CalculateEvapDewPtTemp(ByVal midPtEvapTemp As Double, ByVal enthalpy As Double) As Double
         Dim NeEvapEnth, NePrsr, NeSatTemp, Mah, NeNCentTemp, NeError As Double
         ' Same search as for condensing, starting 5 above the mid-point and stopping at any gap of
-        ' 0.005 or less. Returns 0 on any exception.
+        ' 0.005 or less. An exception goes to the caller, which then returns 0|0.
         NeNCentTemp = midPtEvapTemp + 5
         Try
             NeError = 1
@@ -389,7 +389,7 @@ Partial Public Class PSSManagerCom
 
             Return NeNCentTemp
         Catch ex As Exception
-            Return 0
+            Throw
         End Try
     End Function
 

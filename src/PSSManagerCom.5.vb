@@ -142,7 +142,7 @@ Partial Public Class PSSManagerCom
                 InputData.ConstRG = .Item("rt_ConstRG")
                 InputData.SC_File = .Item("rt_Subcool")
                 InputData.SH_File = .Item("rt_SuperHeat")
-                InputData.RG_File = IIf(IsDBNull(.Item("rt_Ambient")), 65, IIf(.Item("rt_ReturnGasTemp").ToString = "", 65, .Item("rt_ReturnGasTemp").ToString))
+                InputData.RG_File = IIf(IsDBNull(.Item("rt_ReturnGasTemp")), 65, IIf(.Item("rt_ReturnGasTemp").ToString = "", 65, .Item("rt_ReturnGasTemp").ToString))
                 If Setting.ToLower() = "rg" Then
                     SettingName = "RG"
                     InputData.ReturnGasTemp = RGSH

@@ -157,7 +157,7 @@ Partial Public Class PSSManagerCom
             ' back as the error string.
             InputData.SC_File = dataRow("rt_Subcool")
             InputData.SH_File = dataRow("rt_SuperHeat")
-            InputData.RG_File = IIf(IsDBNull(dataRow("rt_Ambient")), 65, IIf(dataRow("rt_ReturnGasTemp").ToString = "", 65, dataRow("rt_ReturnGasTemp").ToString))
+            InputData.RG_File = IIf(IsDBNull(dataRow("rt_ReturnGasTemp")), 65, IIf(dataRow("rt_ReturnGasTemp").ToString = "", 65, dataRow("rt_ReturnGasTemp").ToString))
             ' In RG mode RGSH is the return gas temperature: RGSH 20 with EvapTemp -10 gives
             ' superheat 30. In SH mode RGSH is the superheat: 10 with -10 gives return gas 0.
             ' Default ignores RGSH and uses the rated values.

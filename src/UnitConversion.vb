@@ -96,7 +96,7 @@ Public Class UnitConversion
             Case UConversion.LBS_To_KGS
                 dblOutput = CDbl(FormatNumber(dblInput * 0.45359237, DecimalPlaces))
             Case UConversion.LBS_To_KGH
-                dblOutput = CDbl(FormatNumber(dblInput * 0.45359237 / 60, DecimalPlaces))
+                dblOutput = CDbl(FormatNumber(dblInput * 0.45359237 * 3600, DecimalPlaces))
             Case UConversion.KGH_To_LBH
                 dblOutput = CDbl(FormatNumber(dblInput * 2.20462, DecimalPlaces))
             Case UConversion.KGS_To_LBS
@@ -145,7 +145,7 @@ Public Class UnitConversion
             Case UConversion.M_to_Ft
                 dblOutput = CDbl(FormatNumber(dblInput * 3.2808, DecimalPlaces))
             Case UConversion.Ft_to_cm
-                dblOutput = CDbl(FormatNumber(dblInput * 2.54, DecimalPlaces))
+                dblOutput = CDbl(FormatNumber(dblInput * 30.48, DecimalPlaces))
             Case UConversion.U_to_SImode
                 ' 5.678263 and the modeSI_to_U factor are near reciprocals, since 1 / 5.678263 is
                 ' about 0.1761, so a round trip drifts slightly.
@@ -168,7 +168,7 @@ Public Class UnitConversion
             Case UConversion.JMOLK_To_BTULBMR '# Joule/Kg-K
                 dblOutput = CDbl(FormatNumber(dblInput * 0.0024487339600144597, DecimalPlaces))
             Case UConversion.CM2_to_FT2
-                dblOutput = CDbl(FormatNumber(dblInput * 10.763910416709722, DecimalPlaces))
+                dblOutput = CDbl(FormatNumber(dblInput * 0.0010763910416709722, DecimalPlaces))
             Case Else
                 ' Shows a modal box, so the calling thread waits until it is dismissed before -1
                 ' is returned.

@@ -67,6 +67,7 @@ Public NotInheritable Class clsDataAccessLayer
             conConnection.Open()
             Return ExecuteNonQuery(conConnection, enumCommandType, strcommandText, arrCommandParameters)
         Catch eX As Exception
+            Throw
         Finally
             ' The Finally block runs after the inner call has returned its count, so the
             ' connection is closed only once the command has finished.
@@ -95,6 +96,7 @@ Public NotInheritable Class clsDataAccessLayer
             cmdoledbCommand.Parameters.Clear()
             Return intProcessed
         Catch eX As Exception
+            Throw
         Finally
             cmdoledbCommand.Dispose()
         End Try
@@ -115,6 +117,7 @@ Public NotInheritable Class clsDataAccessLayer
             cmdoledbCommand.Parameters.Clear()
             Return intProcessed
         Catch eX As Exception
+            Throw
         Finally
             cmdoledbCommand.Dispose()
         End Try
@@ -130,8 +133,12 @@ Public NotInheritable Class clsDataAccessLayer
 
     Public Shared Function ExecuteDataset(ByVal strConnectionString As String, ByVal enumCommandType As CommandType, ByVal strcommandText As String, ByVal ParamArray arrCommandParameters() As OleDbParameter) As DataSet
         Dim conConnection As New OleDbConnection(strConnectionString)
-        conConnection.Open()
-        Return ExecuteDataset(conConnection, enumCommandType, strcommandText, arrCommandParameters)
+        Try
+            conConnection.Open()
+            Return ExecuteDataset(conConnection, enumCommandType, strcommandText, arrCommandParameters)
+        Finally
+            conConnection.Close()
+        End Try
     End Function
 
     Public Shared Function ExecuteDataset(ByVal conConnection As OleDbConnection, ByVal enumCommandType As CommandType, ByVal strCommandText As String) As DataSet
@@ -179,12 +186,12 @@ Public NotInheritable Class clsDataAccessLayer
         Try
             'create & open an OleDbConnection
             conConnection.Open()
-
+            Return ExecuteScalar(conConnection, enumCommandType, strCommandText, arrCommandParameters)
         Catch eX As Exception
+            Throw
         Finally
             conConnection.Close()
         End Try
-        Return ExecuteScalar(conConnection, enumCommandType, strCommandText, arrCommandParameters)
     End Function
 
     Public Shared Function ExecuteScalar(ByVal oledbconConnection As oleDBConnection, ByVal enumCommandType As CommandType, ByVal strCommandText As String) As Object
@@ -327,11 +334,16 @@ Public NotInheritable Class clsDataAccessLayer
     Public Shared Function ExecuteReader(ByVal strConnectionString As String, ByVal enumCommandType As CommandType, ByVal strCommandText As String, ByVal ParamArray arrCommandParameters() As OleDbParameter) As OleDbDataReader
         'create & open an OleDbConnection
         Dim conConnection As New OleDbConnection(strConnectionString)
-        ' This connection is not closed here. It belongs to the returned reader and closes only
-        ' when that reader is closed.
+        ' This connection belongs to the returned reader and closes when that reader is closed. It
+        ' is closed here only when no reader could be made.
         conConnection.Open()
-        'call the overload that takes a connection in place of the connection string
-        Return ExecuteReader(conConnection, Nothing, enumCommandType, strCommandText, arrCommandParameters, OleDbConnectionOwnership.Internal)
+        Try
+            'call the overload that takes a connection in place of the connection string
+            Return ExecuteReader(conConnection, Nothing, enumCommandType, strCommandText, arrCommandParameters, OleDbConnectionOwnership.Internal)
+        Catch eX As Exception
+            conConnection.Close()
+            Throw
+        End Try
     End Function
 
     Public Shared Function ExecuteReader(ByVal conConnection As OleDbConnection, ByVal enumCommandType As CommandType, ByVal strCommandText As String) As OleDbDataReader

@@ -41,8 +41,25 @@ Public Class DataAccessLayerTests
     Public Sub ReportsMissingFilesBadQueriesAndMissingRows()
         Dim missing As String = Jet(Folder, "X")
         Assert.ThrowsAny(Of Exception)(Function() clsDataAccessLayer.GetDatatable(missing, CommandType.Text, "SELECT 1"))
-        Assert.Equal(0, clsDataAccessLayer.ExecuteNonQuery(missing, CommandType.Text, "DELETE FROM CompressorList"))
+        Assert.ThrowsAny(Of Exception)(Function() clsDataAccessLayer.ExecuteNonQuery(missing, CommandType.Text, "DELETE FROM CompressorList"))
+        Dim connection As New OleDbConnection(Ratings)
+        connection.Open()
+        Assert.ThrowsAny(Of Exception)(Function() clsDataAccessLayer.ExecuteNonQuery(connection, CommandType.Text, "DELETE FROM Nowhere"))
+        Dim transaction As OleDbTransaction = connection.BeginTransaction()
+        Assert.ThrowsAny(Of Exception)(Function() clsDataAccessLayer.ExecuteNonQuery(transaction, CommandType.Text, "DELETE FROM Nowhere"))
+        connection.Close()
         Assert.Null(clsDataAccessLayer.GetRefrigerantTable("SELECT Nothing FROM Nowhere", Ratings))
         Assert.Null(clsDataAccessLayer.ExecuteScalar(Ratings, CommandType.Text, "SELECT FC_Model FROM CompressorList WHERE FC_Model = 'none'"))
+    End Sub
+
+    <Fact>
+    Public Sub ClosesTheConnectionsItOpens()
+        Dim folder As String = MakeFolder()
+        Dim ratings As String = Jet(folder, "P")
+        clsDataAccessLayer.ExecuteScalar(ratings, CommandType.Text, "SELECT 1")
+        clsDataAccessLayer.ExecuteDataset(ratings, CommandType.Text, "SELECT 1")
+        Microsoft.Data.Sqlite.SqliteConnection.ClearAllPools()
+        Dim opened = Directory.GetFiles("/proc/self/fd").Select(Function(fd) New FileInfo(fd).LinkTarget)
+        Assert.DoesNotContain(Path.Combine(folder, "Data", "P.mdb"), opened)
     End Sub
 End Class

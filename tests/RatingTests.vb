@@ -89,6 +89,21 @@ Public Class RatingTests
         Assert.StartsWith("No Model Found", Com.GetSubCriticalPerf("ZO34K3E-TFD", "50", "460", "Default", 0, -22, 14, 10, 300))
     End Sub
 
+    ''' <summary>
+    ''' The rated return gas, here 40, is read when the row has no ambient.
+    ''' </summary>
+    <Fact>
+    Public Sub ReadsTheRatedReturnGasOfARowWithoutAnAmbient()
+        Dim results As New List(Of String)
+        For Each change As String In {"", ", RT_Ambient = NULL"}
+            Dim folder As String = MakeFolder()
+            clsDataAccessLayer.ExecuteNonQuery(Jet(folder, "P"), CommandType.Text, "UPDATE dbo_Rating SET RT_ReturnGasTemp = 40" & change)
+            Com.setWorkingDir(folder)
+            results.Add(Rate("ZS21KAE-TFD", "R-404A", 120, 20, "Return gas")(8) & Com.GetTCPerf("ZTI36KCE-TFD", "60", "460", "Default", 0, 20, 95, 10, 1300) & Com.GetSubCriticalPerf("ZO34K3E-TFD", "60", "460", "Default", 0, -22, 14, 10, 300))
+        Next
+        Assert.Equal(results(0), results(1))
+    End Sub
+
     <Fact>
     Public Sub ComputesThePublicHelpersAfterARating()
         Rate("ZF18KVE-TFD", "R-407C", 120, 20, injection:="vi")

@@ -37,6 +37,15 @@ Public Class RunPSS_HPTests
     End Sub
 
     <Fact>
+    Public Sub ClosesARunningCopyOfTheTool()
+        Dim folder As String = Directory.CreateTempSubdirectory("pss").FullName
+        File.Copy("/bin/sleep", Path.Combine(folder, "pss"))
+        Dim running As Process = Process.Start(Path.Combine(folder, "pss"), "30")
+        RunIn(folder)
+        Assert.True(running.WaitForExit(5000))
+    End Sub
+
+    <Fact>
     Public Sub WritesNothingWithoutTheToolFolder()
         RunIn(Directory.CreateTempSubdirectory("pss").FullName)
         Assert.False(File.Exists(CommandFile))

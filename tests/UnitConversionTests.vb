@@ -18,6 +18,13 @@ Public Class UnitConversionTests
     End Sub
 
     <Fact>
+    Public Sub ScalesLengthFlowAndAreaByTheirOwnFactors()
+        Assert.Equal(30.48, UnitConversion.UnitConvert(1, UConversion.Ft_to_cm, 2))
+        Assert.Equal(1632.93, UnitConversion.UnitConvert(1, UConversion.LBS_To_KGH, 2))
+        Assert.Equal(10.76, UnitConversion.UnitConvert(10000, UConversion.CM2_to_FT2, 2))
+    End Sub
+
+    <Fact>
     Public Sub GivesMinusOneForAnUnlistedConversion()
         Assert.Equal(-1, UnitConversion.UnitConvert(100, CType(999, UConversion), 2))
     End Sub

@@ -12,7 +12,7 @@ Public NotInheritable Class clsDataAccessLayer
     ''' <summary>
     ''' The parameter array must not be Nothing. PrepareCommand checks this before calling.
     ''' </summary>
-    Private Shared Sub AttachParameters(ByVal oledbcmdCommand As oleDBCommand, ByVal prmCommandParameters() As oleDBParameter)
+    Private Shared Sub AttachParameters(ByVal oledbcmdCommand As OleDbCommand, ByVal prmCommandParameters() As OleDbParameter)
         For Each prmParameter As OleDbParameter In prmCommandParameters
             ' An InputOutput parameter with no value is given DBNull, so the provider receives a
             ' database null for it.
@@ -23,7 +23,7 @@ Public NotInheritable Class clsDataAccessLayer
         Next
     End Sub
 
-    Private Shared Sub AssignParameterValues(ByVal prmCommandParameters() As oleDBParameter, ByVal objParameterValues() As Object)
+    Private Shared Sub AssignParameterValues(ByVal prmCommandParameters() As OleDbParameter, ByVal objParameterValues() As Object)
         ' Values are matched to parameters by position, so both arrays must be in the same order.
         ' With 3 parameters, values(0) to values(2) go to parameters(0) to parameters(2).
         If (prmCommandParameters Is Nothing And objParameterValues Is Nothing) Then Return
@@ -40,7 +40,7 @@ Public NotInheritable Class clsDataAccessLayer
     ''' Opens the connection only if it is not already open, so an open connection is reused as it
     ''' is. A transaction and parameters are attached only when given.
     ''' </summary>
-    Private Shared Sub PrepareCommand(ByVal cmdoledbCommand As oleDBCommand, ByVal oledbconConnection As oleDBConnection, ByVal trnTransaction As oleDBTransaction, ByVal enumCommandType As CommandType, ByVal strCommandText As String, ByVal prmCommandParameters() As OleDbParameter)
+    Private Shared Sub PrepareCommand(ByVal cmdoledbCommand As OleDbCommand, ByVal oledbconConnection As OleDbConnection, ByVal trnTransaction As OleDbTransaction, ByVal enumCommandType As CommandType, ByVal strCommandText As String, ByVal prmCommandParameters() As OleDbParameter)
         If oledbconConnection.State <> ConnectionState.Open Then oledbconConnection.Open()
         cmdoledbCommand.Connection = oledbconConnection
         cmdoledbCommand.CommandText = strCommandText
@@ -60,7 +60,7 @@ Public NotInheritable Class clsDataAccessLayer
         Return ExecuteNonQuery(strConnectionString, enumCommandType, strcommandText, CType(Nothing, OleDbParameter()))
     End Function
 
-    Public Shared Function ExecuteNonQuery(ByVal strConnectionString As String, ByVal enumCommandType As CommandType, ByVal strcommandText As String, ByVal ParamArray arrCommandParameters() As oleDBParameter) As Integer
+    Public Shared Function ExecuteNonQuery(ByVal strConnectionString As String, ByVal enumCommandType As CommandType, ByVal strcommandText As String, ByVal ParamArray arrCommandParameters() As OleDbParameter) As Integer
         'create & open an OleDbConnection
         Dim conConnection As New OleDbConnection(strConnectionString)
         Try
@@ -78,15 +78,15 @@ Public NotInheritable Class clsDataAccessLayer
     End Function
 
     Public Shared Function ExecuteNonQuery(ByVal oledbconConnection As OleDbConnection, ByVal enumCommandType As CommandType, ByVal strCommandText As String) As Integer
-        Return ExecuteNonQuery(oledbconConnection, enumCommandType, strCommandText, CType(Nothing, oleDBParameter()))
+        Return ExecuteNonQuery(oledbconConnection, enumCommandType, strCommandText, CType(Nothing, OleDbParameter()))
     End Function
 
     ''' <summary>
     ''' If the caller's connection is closed, PrepareCommand opens it and it is left open
     ''' afterwards. Closing it is the caller's job.
     ''' </summary>
-    Public Shared Function ExecuteNonQuery(ByVal oledbconConnection As OleDbConnection, ByVal enumCommandType As CommandType, ByVal strCommandText As String, ByVal ParamArray arrCommandParameters() As oleDBParameter) As Integer
-        Dim cmdoledbCommand As New oleDBCommand
+    Public Shared Function ExecuteNonQuery(ByVal oledbconConnection As OleDbConnection, ByVal enumCommandType As CommandType, ByVal strCommandText As String, ByVal ParamArray arrCommandParameters() As OleDbParameter) As Integer
+        Dim cmdoledbCommand As New OleDbCommand
         Try
             Dim intProcessed As Integer
             PrepareCommand(cmdoledbCommand, oledbconConnection, Nothing, enumCommandType, strCommandText, arrCommandParameters)
@@ -107,7 +107,7 @@ Public NotInheritable Class clsDataAccessLayer
     End Function
 
     Public Shared Function ExecuteNonQuery(ByVal trnTransaction As OleDbTransaction, ByVal enumCommandType As CommandType, ByVal strcommandText As String, ByVal ParamArray arrCommandParameters() As OleDbParameter) As Integer
-        Dim cmdoledbCommand As New oleDBCommand
+        Dim cmdoledbCommand As New OleDbCommand
         Try
             Dim intProcessed As Integer
             ' The command uses the transaction's own connection, so it runs inside that
@@ -146,10 +146,10 @@ Public NotInheritable Class clsDataAccessLayer
     End Function
 
     Public Shared Function ExecuteDataset(ByVal conConnection As OleDbConnection, ByVal enumCommandType As CommandType, ByVal strCommandText As String, ByVal ParamArray arrCommandParameters() As OleDbParameter) As DataSet
-        Dim cmdoledbCommand As New oleDBCommand
+        Dim cmdoledbCommand As New OleDbCommand
         Dim dsData As New DataSet
         PrepareCommand(cmdoledbCommand, conConnection, Nothing, enumCommandType, strCommandText, arrCommandParameters)
-        Dim daAdapter As New oleDBDataAdapter(cmdoledbCommand)
+        Dim daAdapter As New OleDbDataAdapter(cmdoledbCommand)
         ' PrepareCommand has already opened the connection. Fill closes only connections it opened
         ' itself, so this connection stays open after filling.
         daAdapter.Fill(dsData)
@@ -162,11 +162,11 @@ Public NotInheritable Class clsDataAccessLayer
     End Function
 
     Public Shared Function ExecuteDataset(ByVal trnTransaction As OleDbTransaction, ByVal enumCommandType As CommandType, ByVal strCommandText As String, ByVal ParamArray arrCommandParameters() As OleDbParameter) As DataSet
-        Dim cmdoledbCommand As New oleDBCommand
+        Dim cmdoledbCommand As New OleDbCommand
         Dim dsData As New DataSet
         ' Fills on the transaction's connection and inside that transaction.
         PrepareCommand(cmdoledbCommand, trnTransaction.Connection, trnTransaction, enumCommandType, strCommandText, arrCommandParameters)
-        Dim daAdapter As New oleDBDataAdapter(cmdoledbCommand)
+        Dim daAdapter As New OleDbDataAdapter(cmdoledbCommand)
         daAdapter.Fill(dsData)
         cmdoledbCommand.Parameters.Clear()
         Return dsData
@@ -177,12 +177,12 @@ Public NotInheritable Class clsDataAccessLayer
 #Region "ExecuteScalar"
 
     Public Shared Function ExecuteScalar(ByVal strConnectionString As String, ByVal enumCommandType As CommandType, ByVal strCommandText As String) As Object
-        Return ExecuteScalar(strConnectionString, enumCommandType, strCommandText, CType(Nothing, oleDBParameter()))
+        Return ExecuteScalar(strConnectionString, enumCommandType, strCommandText, CType(Nothing, OleDbParameter()))
     End Function
 
-    Public Shared Function ExecuteScalar(ByVal strConnectionString As String, ByVal enumCommandType As CommandType, ByVal strCommandText As String, ByVal ParamArray arrCommandParameters() As oleDBParameter) As Object
+    Public Shared Function ExecuteScalar(ByVal strConnectionString As String, ByVal enumCommandType As CommandType, ByVal strCommandText As String, ByVal ParamArray arrCommandParameters() As OleDbParameter) As Object
 
-        Dim conConnection As New oleDBConnection(strConnectionString)
+        Dim conConnection As New OleDbConnection(strConnectionString)
         Try
             'create & open an OleDbConnection
             conConnection.Open()
@@ -194,17 +194,17 @@ Public NotInheritable Class clsDataAccessLayer
         End Try
     End Function
 
-    Public Shared Function ExecuteScalar(ByVal oledbconConnection As oleDBConnection, ByVal enumCommandType As CommandType, ByVal strCommandText As String) As Object
-        Return ExecuteScalar(oledbconConnection, enumCommandType, strCommandText, CType(Nothing, oleDBParameter()))
+    Public Shared Function ExecuteScalar(ByVal oledbconConnection As OleDbConnection, ByVal enumCommandType As CommandType, ByVal strCommandText As String) As Object
+        Return ExecuteScalar(oledbconConnection, enumCommandType, strCommandText, CType(Nothing, OleDbParameter()))
     End Function
 
     ''' <summary>
     ''' Returns the first column of the first row. Nothing means no row came back, and DBNull means
     ''' the value in that row was null.
     ''' </summary>
-    Public Shared Function ExecuteScalar(ByVal oledbconConnection As oleDBConnection, ByVal enumCommandType As CommandType, ByVal strCommandText As String, ByVal ParamArray arrCommandParameters() As oleDBParameter) As Object
+    Public Shared Function ExecuteScalar(ByVal oledbconConnection As OleDbConnection, ByVal enumCommandType As CommandType, ByVal strCommandText As String, ByVal ParamArray arrCommandParameters() As OleDbParameter) As Object
         Dim objValue As Object
-        Dim cmdoledbCommand As New oleDBCommand
+        Dim cmdoledbCommand As New OleDbCommand
 
         PrepareCommand(cmdoledbCommand, oledbconConnection, Nothing, enumCommandType, strCommandText, arrCommandParameters)
         objValue = cmdoledbCommand.ExecuteScalar()
@@ -213,13 +213,13 @@ Public NotInheritable Class clsDataAccessLayer
         Return objValue
     End Function
 
-    Public Shared Function ExecuteScalar(ByVal trnTransaction As oleDBTransaction, ByVal enumCommandType As CommandType, ByVal strCommandText As String) As Object
-        Return ExecuteScalar(trnTransaction, enumCommandType, strCommandText, CType(Nothing, oleDBParameter()))
+    Public Shared Function ExecuteScalar(ByVal trnTransaction As OleDbTransaction, ByVal enumCommandType As CommandType, ByVal strCommandText As String) As Object
+        Return ExecuteScalar(trnTransaction, enumCommandType, strCommandText, CType(Nothing, OleDbParameter()))
     End Function
 
-    Public Shared Function ExecuteScalar(ByVal trnTransaction As oleDBTransaction, ByVal enumCommandType As CommandType, ByVal strCommandText As String, ByVal ParamArray arrCommandParameters() As oleDBParameter) As Object
+    Public Shared Function ExecuteScalar(ByVal trnTransaction As OleDbTransaction, ByVal enumCommandType As CommandType, ByVal strCommandText As String, ByVal ParamArray arrCommandParameters() As OleDbParameter) As Object
         Dim objValue As Object
-        Dim cmdoledbCommand As New oleDBCommand
+        Dim cmdoledbCommand As New OleDbCommand
 
         PrepareCommand(cmdoledbCommand, trnTransaction.Connection, trnTransaction, enumCommandType, strCommandText, arrCommandParameters)
         objValue = cmdoledbCommand.ExecuteScalar()
@@ -232,9 +232,9 @@ Public NotInheritable Class clsDataAccessLayer
 
     Public Shared Function GetDatatable(ByVal strConnectionString As String, ByVal enumCommandType As CommandType, ByVal strCommandText As String) As DataTable
         Dim dt As New DataTable
-        Dim oleDbdaAdapter As New oleDBDataAdapter
-        Dim oledbconConnection As New oleDBConnection(strConnectionString)
-        Dim cmdoledbCommand As New oleDBCommand
+        Dim oleDbdaAdapter As New OleDbDataAdapter
+        Dim oledbconConnection As New OleDbConnection(strConnectionString)
+        Dim cmdoledbCommand As New OleDbCommand
 
         Try
             With cmdoledbCommand
@@ -271,12 +271,12 @@ Public NotInheritable Class clsDataAccessLayer
         Try
             Dim dt As New DataTable
             Dim ds As New DataSet
-            Dim oleDbConnection As New OleDbConnection
-            oleDbConnection.ConnectionString = strConnString
+            Dim OleDbConnection As New OleDbConnection
+            OleDbConnection.ConnectionString = strConnString
             ' The connection is opened explicitly, so both Fill calls leave it open until it is
             ' closed below.
-            oleDbConnection.Open()
-            Dim dataAdapter As New OleDbDataAdapter(strquery, oleDbConnection)
+            OleDbConnection.Open()
+            Dim dataAdapter As New OleDbDataAdapter(strquery, OleDbConnection)
             'Passing DataAdapter to Builder to build the oldedbcommand and to Get the schema details
             Dim oleDbCmdBuilder As New OleDbCommandBuilder(dataAdapter)
             'To allow Select-operation to get the AutoIncrementing values
@@ -290,8 +290,8 @@ Public NotInheritable Class clsDataAccessLayer
             oleDbCmdBuilder.RefreshSchema()
             'Making Sure to free the resources
             dataAdapter.Dispose()
-            oleDbConnection.Close()
-            oleDbConnection = Nothing
+            OleDbConnection.Close()
+            OleDbConnection = Nothing
             Return dt
         Catch ex As Exception
             ' Any failure, whether opening, building or filling, returns Nothing instead of
@@ -312,7 +312,7 @@ Public NotInheritable Class clsDataAccessLayer
 
     Private Shared Function ExecuteReader(ByVal connection As OleDbConnection, ByVal transaction As OleDbTransaction, ByVal commandType As CommandType, ByVal commandText As String, ByVal commandParameters() As OleDbParameter, ByVal connectionOwnership As OleDbConnectionOwnership) As OleDbDataReader
         'create a command and prepare it for execution
-        Dim cmd As New OleDBCommand
+        Dim cmd As New OleDbCommand
         PrepareCommand(cmd, connection, transaction, commandType, commandText, commandParameters)
         Dim myReader As OleDbDataReader
         'create a reader

@@ -11,9 +11,9 @@ Partial Public Class PSSManagerCom
                                                        ByVal intCapacity As Double, ByVal intPower As Double, ByVal strRatingRefNo As String, Optional ByVal isMetric As Boolean = False, Optional ByVal IsEVI As Boolean = False, Optional ByVal dblSET As Double = 0, Optional ByVal dblCondenserExitSubcooling As Double = 0, Optional ByVal dblInjectionFlowRate As Double = 0, Optional ByVal dblInjectionPressure As Double = 0) As String
         Try
             Dim strProductType, strAmbient, strApplication, strSQL, strDischargeTempCalc As String
-            Dim dblDischargeAdjustment, dblTempDelta, dblDischargeDelta, dblEps, dblTpeFactor, dblLiqPres, dblLiqEnthal As Double
+            Dim dblDischargeAdjustment, dblTempDelta, dblDischargeDelta, dblEps, dblTpeFactor, dblPowerTemp, dblPowerEnthalpy As Double
             Dim dblCoeff_M0, dblCoeff_M1, dblCoeff_M2, dblCoeff_M3, dblCoeff_M4, dblCoeff_M5, dblCoeff_M6, dblCoeff_M7, dblCoeff_M8, dblCoeff_M9 As Double
-            Dim dblDSH, dblDTdew, dblTdew, dblPdew, dblMi, dblMe, dblSe, dblMassFlowSqrt, dblEVISatTemp As Double
+            Dim dblDSH, dblDTdew, dblCondPdew, dblEvapPdew, dblMi, dblMe, dblSe, dblPressureRatio, dblEVISatTemp As Double
             Dim dtbResult As New DataTable
             strDischargeTempCalc = "NA"
             strRefrigerant = strRefrigerant.Replace("-", "")
@@ -70,12 +70,11 @@ Partial Public Class PSSManagerCom
             End If
 
             'Entering Temp @ the Compressor (Evap Exit)
-            dblPdew = Format(objPerf.P_Dew_(strRefrigerant, dblEvapTemp), "0.000")
-            ' Both values come from P_Dew_: dblPdew at the evaporating temperature and dblTdew at
-            ' the condensing temperature. dblMassFlowSqrt is their ratio.
-            dblTdew = Format(objPerf.P_Dew_(strRefrigerant, dblCondTemp), "0.00")
+            dblEvapPdew = Format(objPerf.P_Dew_(strRefrigerant, dblEvapTemp), "0.000")
+            ' dblPressureRatio below is the condensing dew pressure over the evaporating one.
+            dblCondPdew = Format(objPerf.P_Dew_(strRefrigerant, dblCondTemp), "0.00")
             'Enthalpy @ Evap Dew & Enthalpy @ Cond Dew
-            dblMi = Format(objPerf.E_tp(dblRG, dblPdew, strRefrigerant), "0.00")
+            dblMi = Format(objPerf.E_tp(dblRG, dblEvapPdew, strRefrigerant), "0.00")
             If IsEVI Then
                 ' In metric, dblSET was converted as a temperature and the subcooling as a
                 ' difference, so both are Fahrenheit before they are added.
@@ -84,25 +83,25 @@ Partial Public Class PSSManagerCom
                 ' Mixes the suction and injection streams by mass, with power turned into Btu/h by
                 ' 3.412. Example: power 1000, flows 100 and 20, enthalpies 110 and 40 give (3412 +
                 ' 11000 + 800) / 120 = 126.77.
-                dblLiqEnthal = Format(((intPower * 3.412 + dblRefrigerantMassFlowRate * dblMi + dblInjectionFlowRate * dblMe) / (dblRefrigerantMassFlowRate + dblInjectionFlowRate)), "0.00")
-                dblLiqPres = Format(objPerf.T_pe(dblTdew, dblLiqEnthal, strRefrigerant, 0), "0.00")
+                dblPowerEnthalpy = Format(((intPower * 3.412 + dblRefrigerantMassFlowRate * dblMi + dblInjectionFlowRate * dblMe) / (dblRefrigerantMassFlowRate + dblInjectionFlowRate)), "0.00")
+                dblPowerTemp = Format(objPerf.T_pe(dblCondPdew, dblPowerEnthalpy, strRefrigerant, 0), "0.00")
                 'VCO - 2155 - calculating DSH through static head
                 dblDSH = Format((CDbl(strAmbient) - dblRG) * ((dblRefrigerantMassFlowRate / 100) ^ (-0.8)), "0.0000")
                 ' Unlike dblDSH, this term scales by total flow including the injection side.
-                dblDTdew = Format((dblLiqPres - CDbl(strAmbient)) * ((dblRefrigerantMassFlowRate + dblInjectionFlowRate) / 100) ^ (-0.8), "0.0000")
+                dblDTdew = Format((dblPowerTemp - CDbl(strAmbient)) * ((dblRefrigerantMassFlowRate + dblInjectionFlowRate) / 100) ^ (-0.8), "0.0000")
 
-                dblMassFlowSqrt = Format((dblTdew / dblPdew), "0.0000")
+                dblPressureRatio = Format((dblCondPdew / dblEvapPdew), "0.0000")
                 'VCO - 3921
-                dblDischargeAdjustment = dblCoeff_M0 + (dblCoeff_M1 * dblDSH ^ 2) + (dblCoeff_M2 * dblDTdew ^ 2) + (dblCoeff_M3 * dblMassFlowSqrt ^ 2) + (dblCoeff_M4 * (dblDSH * dblDTdew)) + (dblCoeff_M5 * (dblDSH * dblMassFlowSqrt)) + (dblCoeff_M6 * (dblDTdew * dblMassFlowSqrt)) + (dblCoeff_M7 * dblDSH) + (dblCoeff_M8 * dblDTdew) + (dblCoeff_M9 * dblMassFlowSqrt)
+                dblDischargeAdjustment = dblCoeff_M0 + (dblCoeff_M1 * dblDSH ^ 2) + (dblCoeff_M2 * dblDTdew ^ 2) + (dblCoeff_M3 * dblPressureRatio ^ 2) + (dblCoeff_M4 * (dblDSH * dblDTdew)) + (dblCoeff_M5 * (dblDSH * dblPressureRatio)) + (dblCoeff_M6 * (dblDTdew * dblPressureRatio)) + (dblCoeff_M7 * dblDSH) + (dblCoeff_M8 * dblDTdew) + (dblCoeff_M9 * dblPressureRatio)
                 'end vco - 2155
-                strDischargeTempCalc = CInt(dblLiqPres - dblDischargeAdjustment)
+                strDischargeTempCalc = CInt(dblPowerTemp - dblDischargeAdjustment)
             Else
-                dblLiqEnthal = Format(dblMi + ((intPower / dblRefrigerantMassFlowRate) * 3.412), "0.00")
+                dblPowerEnthalpy = Format(dblMi + ((intPower / dblRefrigerantMassFlowRate) * 3.412), "0.00")
                 ' Entering Liq Enthal @ the Cond Inlet
-                dblSe = Format(objPerf.S_tp(dblRG, dblPdew, strRefrigerant), "0.00000")
+                dblSe = Format(objPerf.S_tp(dblRG, dblEvapPdew, strRefrigerant), "0.00000")
                 ' The z formula below divides by dblTpeFactor, which this method passes here and
                 ' assigns nowhere else. Keep this call before that formula.
-                dblLiqPres = Format(objPerf.T_pe(dblTdew, dblLiqEnthal, strRefrigerant, dblTpeFactor), "0.00")
+                dblPowerTemp = Format(objPerf.T_pe(dblCondPdew, dblPowerEnthalpy, strRefrigerant, dblTpeFactor), "0.00")
 
                 ' Calc. Delta from Model in Datasheet
                 If strProductType.ToLower = "d" Then
@@ -119,21 +118,21 @@ Partial Public Class PSSManagerCom
                     ' (flow/100)^-0.8 is 1 at flow 100, so ambient 95 and RG 65 give 30. At flow
                     ' 200 the factor is about 0.574, giving about 17.2.
                     dblDSH = Format((CDbl(strAmbient) - dblRG) * ((dblRefrigerantMassFlowRate / 100) ^ (-0.8)), "0.0000")
-                    dblDTdew = Format((dblLiqPres - CDbl(strAmbient)) * ((dblRefrigerantMassFlowRate / 100) ^ (-0.8)), "0.0000")
-                    dblMassFlowSqrt = Format((dblTdew / dblPdew), "0.0000")
-                    ' Second-order surface in x = dblDSH, y = dblDTdew, z = dblMassFlowSqrt: M0 +
+                    dblDTdew = Format((dblPowerTemp - CDbl(strAmbient)) * ((dblRefrigerantMassFlowRate / 100) ^ (-0.8)), "0.0000")
+                    dblPressureRatio = Format((dblCondPdew / dblEvapPdew), "0.0000")
+                    ' Second-order surface in x = dblDSH, y = dblDTdew, z = dblPressureRatio: M0 +
                     ' M1x² + M2y² + M3z² + M4xy + M5xz + M6yz + M7x + M8y + M9z. The EVI path uses
                     ' the same form.
-                    dblDischargeAdjustment = dblCoeff_M0 + (dblCoeff_M1 * dblDSH ^ 2) + (dblCoeff_M2 * dblDTdew ^ 2) + (dblCoeff_M3 * dblMassFlowSqrt ^ 2) + (dblCoeff_M4 * (dblDSH * dblDTdew)) + (dblCoeff_M5 * (dblDSH * dblMassFlowSqrt)) + (dblCoeff_M6 * (dblDTdew * dblMassFlowSqrt)) + (dblCoeff_M7 * dblDSH) + (dblCoeff_M8 * dblDTdew) + (dblCoeff_M9 * dblMassFlowSqrt)
-                    strDischargeTempCalc = CInt(dblLiqPres - dblDischargeAdjustment)
+                    dblDischargeAdjustment = dblCoeff_M0 + (dblCoeff_M1 * dblDSH ^ 2) + (dblCoeff_M2 * dblDTdew ^ 2) + (dblCoeff_M3 * dblPressureRatio ^ 2) + (dblCoeff_M4 * (dblDSH * dblDTdew)) + (dblCoeff_M5 * (dblDSH * dblPressureRatio)) + (dblCoeff_M6 * (dblDTdew * dblPressureRatio)) + (dblCoeff_M7 * dblDSH) + (dblCoeff_M8 * dblDTdew) + (dblCoeff_M9 * dblPressureRatio)
+                    strDischargeTempCalc = CInt(dblPowerTemp - dblDischargeAdjustment)
                 Else
                     dblDischargeAdjustment = Format(dblRefrigerantMassFlowRate ^ (-0.8) / dblTpeFactor, "0.000")
-                    dblTempDelta = Format(dblLiqPres - CDbl(strAmbient), "0.0")
+                    dblTempDelta = Format(dblPowerTemp - CDbl(strAmbient), "0.0")
                     ' Example: flow 100 and factor 1 give an adjustment of 0.025 after rounding. A
                     ' 30 degree delta then gives 2.6564 × 30 × 0.025 + 1.428 ≈ 3.42.
                     dblDischargeDelta = 2.6564 * dblTempDelta * dblDischargeAdjustment + 1.428
                     ' CInt rounds to a whole degree with halves to even, so 180.5 becomes 180.
-                    strDischargeTempCalc = CInt(dblLiqPres - dblDischargeDelta)
+                    strDischargeTempCalc = CInt(dblPowerTemp - dblDischargeDelta)
                 End If
             End If
             ' For Capacity Table
@@ -167,7 +166,7 @@ Partial Public Class PSSManagerCom
         'VCO - 3924
         Try
             Dim strDischargeTempCalc As String
-            Dim dblMi, dblLiqEnth, dblLiqPress, dblCondPress, dblEvapPress, dblTpeFactor As Double
+            Dim dblMi, dblPowerEnthalpy, dblPowerTemp, dblCondPress, dblEvapPress, dblTpeFactor As Double
             strDischargeTempCalc = "NA"
             If isMetric Then
                 dblEvapTemp = UnitConversion.UnitConvert(dblEvapTemp, UConversion.Celcius_To_Fahrenheit, 0)
@@ -178,13 +177,13 @@ Partial Public Class PSSManagerCom
             'Entering Temp @ the Compressor (Evap Exit)
             dblEvapPress = Format(objPerf.P_Dew_(strRefrigerant, dblEvapTemp), "0.000")
             dblMi = Format(objPerf.E_tp(dblRG, dblEvapPress, strRefrigerant), "0.00")
-            dblLiqEnth = Format(dblMi + ((intPower / dblRefrigerantMassFlowRate) * 3.412), "0.00")
+            dblPowerEnthalpy = Format(dblMi + ((intPower / dblRefrigerantMassFlowRate) * 3.412), "0.00")
             dblCondPress = Format(objPerf.P_Dew_(strRefrigerant, dblCondTemp), "0.00")
-            dblLiqPress = Format(objPerf.T_pe(dblCondPress, dblLiqEnth, strRefrigerant, dblTpeFactor), "0.00")
+            dblPowerTemp = Format(objPerf.T_pe(dblCondPress, dblPowerEnthalpy, strRefrigerant, dblTpeFactor), "0.00")
 
             'VCO - 2155 - changing discharge temp formula
             'VCO - 3924
-            strDischargeTempCalc = dblLiqPress - 3.1798 * (dblLiqPress - 95) * (dblRefrigerantMassFlowRate ^ (-0.8)) / dblTpeFactor - 2.3427
+            strDischargeTempCalc = dblPowerTemp - 3.1798 * (dblPowerTemp - 95) * (dblRefrigerantMassFlowRate ^ (-0.8)) / dblTpeFactor - 2.3427
             If isMetric Then
                 strDischargeTempCalc = UnitConversion.UnitConvert(strDischargeTempCalc, UConversion.Fahrenheit_To_Celcius, 0)
             End If
@@ -209,28 +208,27 @@ Partial Public Class PSSManagerCom
         Dim Enthalpy, Denthalpy, Entropy As Double
         Try
             Dim RefrigMassBtuperHr As Double
-            Dim SPVol, BPTemp, LiquidTemperature, Tdew, Pdew, EntryEnthalpy, ExitEnthalpy, EnthalpyAftSubcool, EnthalpyAftMechSubcool, EnthalpyLiquidTemp As Double
+            Dim SPVol, BPTemp, LiquidTemperature, PdewEvap, PdewCond, EntryEnthalpy, SuctionEntropy, EnthalpyAftSubcool, EnthalpyAftMechSubcool, EnthalpyLiquidTemp As Double
             Dim CompPowerCDV As Double
             Dim StaticHeat(2), dblHeatRejectionVal(2), StaticPercentage(2), dblHeatRejectionPercentage(2) As Double
             Dim dblSubcoolingEnthalpy, dblEconEnthalpy, dblAuxEnthalpy As Double
             RefrigMassBtuperHr = EvapExitRefrigMassFlow + InjectionSideRefrigMassFlow
             SPVol = -0.01704 * Tc + 0.0000561 * (Tc ^ 2) + 1.314
             LiquidTemperature = objPerf.LiquidTemp(Tc, Te, dblSubcooling, "R-" & RefrigernatSplitVal)
-            ' Tdew holds P_Dew_ at Te and Pdew holds it at Tc.
-            Tdew = System.Math.Round(objPerf.P_Dew_("", Te), 3)
-            Pdew = System.Math.Round(objPerf.P_Dew_("", Tc), 3)
+            PdewEvap = System.Math.Round(objPerf.P_Dew_("", Te), 3)
+            PdewCond = System.Math.Round(objPerf.P_Dew_("", Tc), 3)
             BPTemp = System.Math.Round(objPerf.BPT, 2)
-            ' ExitEnthalpy holds the S_tp result, and E_ps pairs it with Pdew to give
-            ' EntryEnthalpy, the start of the desuperheat part.
-            ExitEnthalpy = System.Math.Round(objPerf.S_tp(RG, Tdew, "R" & RefrigernatSplitVal), 5)
-            EntryEnthalpy = System.Math.Round(objPerf.E_ps(Pdew, ExitEnthalpy, "R" & RefrigernatSplitVal), 2)
+            ' E_ps pairs the suction entropy with PdewCond to give EntryEnthalpy, the start of the
+            ' desuperheat part.
+            SuctionEntropy = System.Math.Round(objPerf.S_tp(RG, PdewEvap, "R" & RefrigernatSplitVal), 5)
+            EntryEnthalpy = System.Math.Round(objPerf.E_ps(PdewCond, SuctionEntropy, "R" & RefrigernatSplitVal), 2)
             Dim SubcoolingTemp As Double
-            SubcoolingTemp = objPerf.T_Dew_("", Pdew)
+            SubcoolingTemp = objPerf.T_Dew_("", PdewCond)
             'call from cmprecips
-            objPerf.ThermalQty("R" & RefrigernatSplitVal, Pdew, 2, Enthalpy, Denthalpy, Entropy)
+            objPerf.ThermalQty("R" & RefrigernatSplitVal, PdewCond, 2, Enthalpy, Denthalpy, Entropy)
             EnthalpyAftSubcool = Format(Enthalpy, "0.00")
-            EnthalpyLiquidTemp = System.Math.Round(objPerf.E_tp(RG, Tdew, "R" & RefrigernatSplitVal), 2)
-            SubcoolingTemp = objPerf.T_Dew_("", Pdew)
+            EnthalpyLiquidTemp = System.Math.Round(objPerf.E_tp(RG, PdewEvap, "R" & RefrigernatSplitVal), 2)
+            SubcoolingTemp = objPerf.T_Dew_("", PdewCond)
 
             'VCO - 3921 - to calculate subcooling  pressure from BPT
             Enthalpy = objPerf.Enthalpy_L_("", BPTemp)
@@ -270,7 +268,7 @@ Partial Public Class PSSManagerCom
             End If
 
             ' Each part is flow times an enthalpy drop. The drops run from entry to the value at
-            ' Pdew, then to liquid at BPTemp, then to the subcooled liquid.
+            ' PdewCond, then to liquid at BPTemp, then to the subcooled liquid.
             StaticHeat(0) = Format((RefrigMassBtuperHr * (EntryEnthalpy - EnthalpyAftSubcool)), "0")
             StaticHeat(1) = Format((RefrigMassBtuperHr * (EnthalpyAftSubcool - EnthalpyAftMechSubcool)), "0")
             StaticHeat(2) = Format((RefrigMassBtuperHr * (EnthalpyAftMechSubcool - dblSubcoolingEnthalpy)), "0")
@@ -327,39 +325,39 @@ Partial Public Class PSSManagerCom
     ''' </summary>
     Public Function CalcDewPtCondEvapTemp(ByVal midPtCondTemp As Double, ByVal midPtEvapTemp As Double, ByVal subcoolingTemp As Double, ByVal blnIsLiq As Boolean) As String
         Dim DPointTemp As String
-        Dim Caent, Cpent, DiffEn, Tee, NeCentTempIn, Tepressureout, Tpressureoutder, NeCentTempOut As Double
-        NeCentTempIn = midPtCondTemp + 5
+        Dim BubbleTemp, LiquidTemp, Correction, TempGap, CondDewTemp, LiquidEnthalpy, MeanTemp, EvapDewTemp As Double
+        CondDewTemp = midPtCondTemp + 5
         Try
-            Tee = 1
+            TempGap = 1
             ' Each pass lowers the guess by half the gap between the mid-point and the mean of the
             ' guess and BPT. Any gap of 0.005 or less, negative included, ends the loop, so it
             ' only closes from above, and the +5 start keeps the first guess high. Example:
             ' mid-point 100, guess 105, BPT 99 give mean 102, gap 2, next guess 104.
-            Do Until Tee <= 0.005
-                objPerf.LiquidTemp(NeCentTempIn, midPtEvapTemp, 0, "")
-                Caent = objPerf.BPT
+            Do Until TempGap <= 0.005
+                objPerf.LiquidTemp(CondDewTemp, midPtEvapTemp, 0, "")
+                BubbleTemp = objPerf.BPT
                 ' The mean uses BPT read right after LiquidTemp for the current guess, so these
                 ' lines must keep their order.
-                Tpressureoutder = (NeCentTempIn + Caent) / 2
-                Tee = Tpressureoutder - midPtCondTemp
-                If Tee <= 0.005 Then
+                MeanTemp = (CondDewTemp + BubbleTemp) / 2
+                TempGap = MeanTemp - midPtCondTemp
+                If TempGap <= 0.005 Then
                     Exit Do
                 Else
-                    DiffEn = Tee / 2
-                    NeCentTempIn = NeCentTempIn - DiffEn
+                    Correction = TempGap / 2
+                    CondDewTemp = CondDewTemp - Correction
                 End If
             Loop
             ' When blnIsLiq is set, subcoolingTemp is already a liquid temperature. Otherwise it
             ' is a difference below the last BPT.
             If blnIsLiq Then
-                Cpent = subcoolingTemp
+                LiquidTemp = subcoolingTemp
             Else
-                Cpent = Caent - subcoolingTemp
+                LiquidTemp = BubbleTemp - subcoolingTemp
             End If
-            Tepressureout = objPerf.Enthalpy_L_("", Cpent)
-            NeCentTempOut = CalculateEvapDewPtTemp(midPtEvapTemp, Tepressureout)
+            LiquidEnthalpy = objPerf.Enthalpy_L_("", LiquidTemp)
+            EvapDewTemp = CalculateEvapDewPtTemp(midPtEvapTemp, LiquidEnthalpy)
 
-            DPointTemp = Math.Round(NeCentTempOut, 1) & "|" & Math.Round(NeCentTempIn, 1)
+            DPointTemp = Math.Round(EvapDewTemp, 1) & "|" & Math.Round(CondDewTemp, 1)
 
         Catch ex As Exception
             DPointTemp = "0|0"
@@ -368,26 +366,26 @@ Partial Public Class PSSManagerCom
     End Function
 
     Private Function CalculateEvapDewPtTemp(ByVal midPtEvapTemp As Double, ByVal enthalpy As Double) As Double
-        Dim NeEvapEnth, NePrsr, NeSatTemp, Mah, NeNCentTemp, NeError As Double
+        Dim MeanTemp, DewPressure, InletTemp, Correction, EvapDewTemp, TempGap As Double
         ' Same search as for condensing, starting 5 above the mid-point and stopping at any gap of
         ' 0.005 or less. An exception goes to the caller, which then returns 0|0.
-        NeNCentTemp = midPtEvapTemp + 5
+        EvapDewTemp = midPtEvapTemp + 5
         Try
-            NeError = 1
-            Do Until NeError <= 0.005
-                NePrsr = objPerf.P_Dew_("", NeNCentTemp)
-                NeSatTemp = objPerf.T_pe(NePrsr, enthalpy, "", 0)
-                NeEvapEnth = (NeSatTemp + NeNCentTemp) / 2
-                NeError = NeEvapEnth - midPtEvapTemp
-                If NeError <= 0.005 Then
+            TempGap = 1
+            Do Until TempGap <= 0.005
+                DewPressure = objPerf.P_Dew_("", EvapDewTemp)
+                InletTemp = objPerf.T_pe(DewPressure, enthalpy, "", 0)
+                MeanTemp = (InletTemp + EvapDewTemp) / 2
+                TempGap = MeanTemp - midPtEvapTemp
+                If TempGap <= 0.005 Then
                     Exit Do
                 Else
-                    Mah = NeError / 2
-                    NeNCentTemp = NeNCentTemp - Mah
+                    Correction = TempGap / 2
+                    EvapDewTemp = EvapDewTemp - Correction
                 End If
             Loop
 
-            Return NeNCentTemp
+            Return EvapDewTemp
         Catch ex As Exception
             Throw
         End Try
@@ -397,14 +395,14 @@ Partial Public Class PSSManagerCom
                                     ByVal dblPower As Double, ByVal dblMassFlow As Double, _
                                     ByVal dblOPtGasCoolerPress As Double) As Double
         Try
-            Dim dblPSat, dblHg, dblElen, dblDschargeTemp As Double
+            Dim dblPSat, dblHg, dblPowerTemp, dblDschargeTemp As Double
             dblPSat = objPerf.P_Dew_("R744", EvapTemp)
             dblHg = objPerf.Enthalpy_V_("R744", dblRG, dblPSat)
             Dim dblEfficiency As Double = 0.95
             ' 1 Btu/h = 0.2931 W, so 2931 of power at flow 100 adds 100 to the suction enthalpy.
-            dblElen = objPerf.T_pe(dblOPtGasCoolerPress, CDbl(((dblPower) / (dblMassFlow * 0.2931) + dblHg)), "R744", 0)
+            dblPowerTemp = objPerf.T_pe(dblOPtGasCoolerPress, ((dblPower) / (dblMassFlow * 0.2931) + dblHg), "R744", 0)
             ' Scales the temperature T_pe returns, so 200 becomes 190.
-            dblDschargeTemp = dblEfficiency * dblElen
+            dblDschargeTemp = dblEfficiency * dblPowerTemp
             calcCO2DischargeTemp = FormatNumber(dblDschargeTemp, 1)
         Catch ex As Exception
             ' The string -999 converts to the Double return value and marks a failure.
@@ -416,22 +414,22 @@ Partial Public Class PSSManagerCom
                                                     ByVal CondTemp As Double, _
                                                     ByVal dblRG As Double, ByVal IsenEfficiency As Double) As Double
         Try
-            Dim dblPdew_Cond, dblDischargeTemp, dblHgas, dblsgas, dblHLiq_Isen, dblWcDataSht, dblWaDash, dblHLiq As Double
+            Dim dblPdew_Cond, dblDischargeTemp, dblHgas, dblsgas, dblHIsen, dblWcDataSht, dblWaDash, dblHDischarge As Double
             Dim dblPdew_Evap As Double
 
             dblPdew_Cond = objPerf.P_Dew_("R744", CondTemp)
             dblPdew_Evap = objPerf.P_Dew_("R744", EvapTemp)
             dblHgas = objPerf.Enthalpy_V_("R744", dblRG, dblPdew_Evap)
             dblsgas = objPerf.Entropy_V_("R744", dblRG, dblPdew_Evap)
-            dblHLiq_Isen = objPerf.E_ps(dblPdew_Cond, dblsgas, "R744")
-            dblWcDataSht = dblHLiq_Isen - dblHgas
+            dblHIsen = objPerf.E_ps(dblPdew_Cond, dblsgas, "R744")
+            dblWcDataSht = dblHIsen - dblHgas
 
             ' IsenEfficiency is a percent, so ideal work 20 at 80 gives 25.
             dblWaDash = dblWcDataSht / (IsenEfficiency / 100)
 
-            dblHLiq = dblHgas + dblWaDash
+            dblHDischarge = dblHgas + dblWaDash
 
-            dblDischargeTemp = objPerf.T_pe(dblPdew_Cond, dblHLiq, "R744", 0)
+            dblDischargeTemp = objPerf.T_pe(dblPdew_Cond, dblHDischarge, "R744", 0)
             calcCO2SubcriticalDischargeTemp = FormatNumber(dblDischargeTemp, 1)
         Catch ex As Exception
             calcCO2SubcriticalDischargeTemp = "-999"

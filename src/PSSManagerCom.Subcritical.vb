@@ -1,6 +1,5 @@
 Option Strict Off
 Option Explicit On
-Imports PerfdllNet
 Partial Public Class PSSManagerCom
 
     ''' <summary>
@@ -40,19 +39,19 @@ Partial Public Class PSSManagerCom
             Dim strConnStringEnv As String
             ConnectionStringCPSEC = strConnString
             Dim strTCPerf_String As String
-            Dim strLevel1Code As String
-            Dim strSearchKW As String = ""
+            Dim strSettingName As String
+            Dim strSuperheat As String = ""
 
-            Dim strFreq, strCurrent, strCapacity, strModels, strMF As String
+            Dim strPower, strCurrent, strMassFlow, strCapacity, strReturnGas As String
 
-            strFreq = FormatNumber("0.0", 1)
+            strPower = FormatNumber("0.0", 1)
             strCurrent = FormatNumber("0.0", 1)
 
-            strCapacity = FormatNumber("0.0", 1)
+            strMassFlow = FormatNumber("0.0", 1)
 
             Dim TempTable As DataTable = New DataTable
 
-            Dim strDataToBeRetrieved As String = ""
+            Dim strMessage As String = ""
 
             strSqlString = "SELECT " & _
                             "DISTINCT CompressorList.FC_RatingRefNo, CompressorList.FC_Model, CompressorList.FC_Refrigerant, CompressorList.FC_Frequency, " & _
@@ -110,8 +109,8 @@ Partial Public Class PSSManagerCom
             ' Keeps the same shape as the error return, so callers can treat field 0 as the
             ' message either way.
             If TempTable.Rows.Count = 0 Then
-                strDataToBeRetrieved = "No Model Found. Select another Model."
-                Return strDataToBeRetrieved & "| | | | | | | | | | | | | | | | | | | | | | | | | | | | "
+                strMessage = "No Model Found. Select another Model."
+                Return strMessage & "| | | | | | | | | | | | | | | | | | | | | | | | | | | | "
             End If
 
             InputData.Application = TempTable.Rows(0)("FC_Application").ToString
@@ -162,16 +161,16 @@ Partial Public Class PSSManagerCom
             ' superheat 30. In SH mode RGSH is the superheat: 10 with -10 gives return gas 0.
             ' Default ignores RGSH and uses the rated values.
             If Setting.ToLower = "rg" Then
-                strLevel1Code = "RG"
+                strSettingName = "RG"
                 InputData.ReturnGasTemp = RGSH
                 InputData.SuperHeat = RGSH - EvapTemp
 
             ElseIf Setting.ToLower = "sh" Then
-                strLevel1Code = "SH"
+                strSettingName = "SH"
                 InputData.ReturnGasTemp = RGSH + EvapTemp
                 InputData.SuperHeat = RGSH
             Else
-                strLevel1Code = "Y"
+                strSettingName = "Y"
                 InputData.ReturnGasTemp = dataRow("RT_ReturnGasTemp")
                 InputData.SuperHeat = dataRow("RT_Superheat")
             End If
@@ -205,12 +204,12 @@ Partial Public Class PSSManagerCom
 
             ' FormatNumber uses the current culture's grouping, so 12345.6 becomes "12,346" under
             ' en-US.
-            strModels = FormatNumber(strPerformanceArr(2), 0)
-            strFreq = FormatNumber(strPerformanceArr(3), 0)
+            strCapacity = FormatNumber(strPerformanceArr(2), 0)
+            strPower = FormatNumber(strPerformanceArr(3), 0)
             strCurrent = FormatNumber(strPerformanceArr(4), 1)
-            strCapacity = FormatNumber(strPerformanceArr(5), 0)
-            strSearchKW = FormatNumber(strPerformanceArr(10), 0)
-            strMF = FormatNumber(strPerformanceArr(11), 0)
+            strMassFlow = FormatNumber(strPerformanceArr(5), 0)
+            strSuperheat = FormatNumber(strPerformanceArr(10), 0)
+            strReturnGas = FormatNumber(strPerformanceArr(11), 0)
 
             ' Uses the unrounded fields 2 and 3, so 9000 over 3000 gives "3.00" regardless of the
             ' rounding above.
@@ -222,7 +221,7 @@ Partial Public Class PSSManagerCom
 
             ' Output order differs from the clsPerfdll result order, and callers index these nine
             ' fields by position.
-            strTCPerf_String = strModels & "|" & strSearchKW & "|" & strCurrent & "|" & strCapacity & "|" & strFreq & "|" & strRatio & "|" & strMF & "|" & strDischargeTemp & "|" & strIsenEfficiency
+            strTCPerf_String = strCapacity & "|" & strSuperheat & "|" & strCurrent & "|" & strMassFlow & "|" & strPower & "|" & strRatio & "|" & strReturnGas & "|" & strDischargeTemp & "|" & strIsenEfficiency
 
             Return strTCPerf_String
         Catch ex As Exception

@@ -1,9 +1,4 @@
-Imports System.Math
-Imports PerfdllNet.clsPerfdll
-Imports System.Web
 Imports System.IO
-Imports Microsoft.Win32
-Imports System.Data.OleDb
 Partial Public Class PSSManagerCom
 
     Public Function GetTCPerf(ByVal Model As String, ByVal Frequency As String, ByVal Voltage As String, ByVal Setting As String, ByVal RGSH As Double, ByVal EvapTemp As Double, ByVal GasCoolerOutlet As Double, ByVal EvapSH As Double, ByVal dblDischargePress As Double) As String
@@ -16,14 +11,14 @@ Partial Public Class PSSManagerCom
         Dim allPerfvals() As String
         Dim ConnectionStringTC As String
         Dim SettingName As String
-        Dim CO2 As String
-        Dim VP As String
+        Dim COP As String
+        Dim MassFlow As String
         Dim Superheat As String
         Dim Subcooling As String
-        Dim VR As String
+        Dim IsenEfficiency As String
         Dim DischargeTemp As String
         Dim HEX_Capacity As String
-        Dim HEX_VC As String
+        Dim HEX_Power As String
         Dim strDataFolder As String
         Try
             ' Order matters: text containing "def" wins over "return", and anything else,
@@ -36,8 +31,6 @@ Partial Public Class PSSManagerCom
             Else
                 Setting = "SH"
             End If
-            strDataFolder = ""
-
             strDataFolder = strWorkingDir
             ' An empty working directory falls back to the two standard install folders, checked
             ' in this order.
@@ -53,7 +46,7 @@ Partial Public Class PSSManagerCom
 
             DischargeTemp = FormatNumber("0.0", 1)
 
-            VR = FormatNumber("0.0", 1)
+            IsenEfficiency = FormatNumber("0.0", 1)
             dt = New DataTable
             SettingName = ""
             sSQL = "SELECT DISTINCT CompressorList.FC_RatingRefNo, CompressorList.FC_Model, " & _
@@ -192,19 +185,19 @@ Partial Public Class PSSManagerCom
 
             ' Fields 2 and 3 of the result are capacity and power. Field 3 also divides field 2
             ' below, so a different field order changes the efficiency.
-            HEX_VC = FormatNumber(allPerfvals(3), 0)
+            HEX_Power = FormatNumber(allPerfvals(3), 0)
             Subcooling = FormatNumber(allPerfvals(4), 1)
-            VP = FormatNumber(allPerfvals(5), 0)
+            MassFlow = FormatNumber(allPerfvals(5), 0)
             Superheat = FormatNumber(allPerfvals(10), 0)
             ReturnGasTemp = FormatNumber(allPerfvals(11), 0)
             ' Efficiency is capacity over power from the unrounded fields. For example, 30000 /
             ' 5000 gives 6.00.
-            CO2 = FormatNumber(allPerfvals(2) / allPerfvals(3), 2)
-            DischargeTemp = FormatNumber(calcCO2DischargeTemp(EvapTemp, InputData.ReturnGasTemp, HEX_VC, VP, dblDischargePress), 1)
-            VR = FormatNumber(allPerfvals(7), 1)
+            COP = FormatNumber(allPerfvals(2) / allPerfvals(3), 2)
+            DischargeTemp = FormatNumber(calcCO2DischargeTemp(EvapTemp, InputData.ReturnGasTemp, HEX_Power, MassFlow, dblDischargePress), 1)
+            IsenEfficiency = FormatNumber(allPerfvals(7), 1)
 
             'Format output and pass back
-            GetTCPerf = HEX_Capacity & "|" & Superheat & "|" & Subcooling & "|" & VP & "|" & HEX_VC & "|" & CO2 & "|" & ReturnGasTemp & "|" & DischargeTemp & "|" & VR
+            GetTCPerf = HEX_Capacity & "|" & Superheat & "|" & Subcooling & "|" & MassFlow & "|" & HEX_Power & "|" & COP & "|" & ReturnGasTemp & "|" & DischargeTemp & "|" & IsenEfficiency
         Catch ex As Exception
             ' Every failure is returned as text instead of being thrown, so the COM caller always
             ' gets a delimited string.

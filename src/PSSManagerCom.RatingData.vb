@@ -1,12 +1,8 @@
-Imports System.Security.Cryptography
 Imports System.Data
-Imports System.Net.Mail
 Imports System.Collections.Generic
 
 Partial Public Class PSSManagerCom
 
-#Region "Global Variables"
-#End Region
     Private Sub GetVaporInjectionCoefficients_ByModel(ByVal RatingRefNo As String, ByRef ConnectionStringRatings As String)
 
         Dim dtbVapor As New DataTable
@@ -95,7 +91,6 @@ Partial Public Class PSSManagerCom
         Dim output As New Dictionary(Of String, String)
 
         Dim dtb As New DataTable
-        Dim strQuery As String
         Dim strEnvData As String = "|"
         Dim i As Integer = 1
         If IsNothing(_dtEnvelope) Then
@@ -218,12 +213,11 @@ Partial Public Class PSSManagerCom
             Dim tmpProdType As String
             Dim tmpApplication As String
             Dim strDischargeTemp As String = "NA"
-            Dim dblPower As Double
+            Dim dblSuctionEnthalpy As Double
             Dim dblEvapPressure As Double
             Dim dblCondPressure As Double
-            Dim Swt As Double
-            Dim Pdew_Drop As Double
-            Dim Swt_Drop As Double
+            Dim PressureRatio As Double
+            Dim TempDrop As Double
 
             dr = New DataTable
 
@@ -261,45 +255,44 @@ Partial Public Class PSSManagerCom
             Dim a9 As Double = -0.5724302
             Dim Tsd As Double = 0.0
             Dim Tsg As Double = 0.0
-            Dim pr_init As Double = 0.0
             Dim pr As Double = 0.0
 
             ' Only product types z and d are estimated. All others return "NA".
             If tmpProdType.ToLower() = "z" Or tmpProdType.ToLower() = "d" Then 'use new coefficients
                 ' Intermediate values are rounded through Format at fixed decimals, and the final
                 ' integer depends on that rounding.
-                dblEvapPressure = CStr(Format(objPerf.P_Dew_(strRefrigerant, dblEvapTemp), "0.000"))
-                dblCondPressure = CStr(Format(objPerf.P_Dew_(strRefrigerant, dblCondTemp), "0.00"))
-                dblPower = CStr(Format(objPerf.E_tp(dblRG, dblEvapPressure, strRefrigerant), "0.00"))
+                dblEvapPressure = Format(objPerf.P_Dew_(strRefrigerant, dblEvapTemp), "0.000")
+                dblCondPressure = Format(objPerf.P_Dew_(strRefrigerant, dblCondTemp), "0.00")
+                dblSuctionEnthalpy = Format(objPerf.E_tp(dblRG, dblEvapPressure, strRefrigerant), "0.00")
 
                 ' The EVI check comes first, so digital EVI models use the default a0 to a9 rather
                 ' than the digital set.
                 If IsEVI Then
                     Dim dblCondenserExitTemp As Double = dblSET + dblCondenserExitSubcooling
-                    Dim dblInjectionEnthalpy As Double = CStr(Format(objPerf.E_tp(dblCondenserExitTemp, dblInjectionPressure, strRefrigerant), "0.00"))
+                    Dim dblInjectionEnthalpy As Double = Format(objPerf.E_tp(dblCondenserExitTemp, dblInjectionPressure, strRefrigerant), "0.00")
                     ' 3.412 is the watts-to-Btu/h factor, so intPower is taken in watts. The
                     ' discharge enthalpy is the flow-weighted mix of suction, injection and motor
                     ' heat.
-                    Dim dblMixedPowerEnthalpy As Double = CStr(Format((intPower * 3.412 + dblRefrigerantMassFlowRate * dblPower + dblInjectionFlowRate * dblInjectionEnthalpy) / (dblRefrigerantMassFlowRate + dblInjectionFlowRate), "0.00"))
-                    Dim dblMixedPowerTemp As Double = CStr(Format(objPerf.T_pe(dblCondPressure, dblMixedPowerEnthalpy, strRefrigerant), "0.00"))
+                    Dim dblMixedPowerEnthalpy As Double = Format((intPower * 3.412 + dblRefrigerantMassFlowRate * dblSuctionEnthalpy + dblInjectionFlowRate * dblInjectionEnthalpy) / (dblRefrigerantMassFlowRate + dblInjectionFlowRate), "0.00")
+                    Dim dblMixedPowerTemp As Double = Format(objPerf.T_pe(dblCondPressure, dblMixedPowerEnthalpy, strRefrigerant), "0.00")
 
                     'output is tx2
-                    Tsd = CStr(Format((CDbl(tmpAmbient) - dblRG) * ((dblRefrigerantMassFlowRate) / 100) ^ (-0.8), "0.0000"))
-                    Tsg = CStr(Format((dblMixedPowerTemp - CDbl(tmpAmbient)) * ((dblRefrigerantMassFlowRate + dblInjectionFlowRate) / 100) ^ (-0.8), "0.0000"))
+                    Tsd = Format((CDbl(tmpAmbient) - dblRG) * ((dblRefrigerantMassFlowRate) / 100) ^ (-0.8), "0.0000")
+                    Tsg = Format((dblMixedPowerTemp - CDbl(tmpAmbient)) * ((dblRefrigerantMassFlowRate + dblInjectionFlowRate) / 100) ^ (-0.8), "0.0000")
                     ' A zero evaporating pressure makes this Infinity, and CInt then overflows
                     ' into the "N/A" catch.
-                    Pdew_Drop = CStr(Format(dblCondPressure / dblEvapPressure, "0.0000"))
-                    Swt_Drop = a0 + a1 * Tsd ^ 2 + a2 * Tsg ^ 2 + a3 * Pdew_Drop ^ 2 + a4 * Tsd * Tsg + a5 * Tsd * Pdew_Drop + a6 * Tsg * Pdew_Drop + a7 * Tsd + a8 * Tsg + a9 * Pdew_Drop
-                    strDischargeTemp = CStr(CInt(dblMixedPowerTemp - Swt_Drop))
+                    PressureRatio = Format(dblCondPressure / dblEvapPressure, "0.0000")
+                    TempDrop = a0 + a1 * Tsd ^ 2 + a2 * Tsg ^ 2 + a3 * PressureRatio ^ 2 + a4 * Tsd * Tsg + a5 * Tsd * PressureRatio + a6 * Tsg * PressureRatio + a7 * Tsd + a8 * Tsg + a9 * PressureRatio
+                    strDischargeTemp = CStr(CInt(dblMixedPowerTemp - TempDrop))
                 Else
                     Dim dblPowerEnthalpy As Double
                     ' Adds the motor heat per unit of mass flow to the suction enthalpy. A zero
                     ' mass flow makes this infinite.
-                    dblPowerEnthalpy = CStr(Format(dblPower + intPower / dblRefrigerantMassFlowRate * 3.412, "0.00"))
-                    Dim dblPowereSuperheat As Double
-                    dblPowereSuperheat = CStr(Format(objPerf.S_tp(dblRG, dblEvapPressure, strRefrigerant), "0.00000"))
+                    dblPowerEnthalpy = Format(dblSuctionEnthalpy + intPower / dblRefrigerantMassFlowRate * 3.412, "0.00")
+                    Dim dblSuctionEntropy As Double
+                    dblSuctionEntropy = Format(objPerf.S_tp(dblRG, dblEvapPressure, strRefrigerant), "0.00000")
                     ' pr is passed into T_pe here and then used as the divisor for OR_ below.
-                    Dim dblPowerTemp As Double = CStr(Format(objPerf.T_pe(dblCondPressure, dblPowerEnthalpy, strRefrigerant, pr), "0.00"))
+                    Dim dblPowerTemp As Double = Format(objPerf.T_pe(dblCondPressure, dblPowerEnthalpy, strRefrigerant, pr), "0.00")
                     If tmpProdType.ToLower() = "d" Then
                         a0 = 12.2610259
                         a1 = 3.409135 / 10
@@ -312,11 +305,11 @@ Partial Public Class PSSManagerCom
                         a8 = 0.8759201
                         a9 = -1.0445701
 
-                        Tsd = CStr(Format((CDbl(tmpAmbient) - dblRG) * ((dblRefrigerantMassFlowRate) / 100) ^ (-0.8), "0.0000"))
-                        Tsg = CStr(Format((dblPowerTemp - CDbl(tmpAmbient)) * ((dblRefrigerantMassFlowRate) / 100) ^ (-0.8), "0.0000"))
-                        Pdew_Drop = CStr(Format(dblCondPressure / dblEvapPressure, "0.0000"))
-                        Swt_Drop = a0 + a1 * Tsd ^ 2 + a2 * Tsg ^ 2 + a3 * Pdew_Drop ^ 2 + a4 * Tsd * Tsg + a5 * Tsd * Pdew_Drop + a6 * Tsg * Pdew_Drop + a7 * Tsd + a8 * Tsg + a9 * Pdew_Drop
-                        strDischargeTemp = CStr(CInt(dblPowerTemp - Swt_Drop))
+                        Tsd = Format((CDbl(tmpAmbient) - dblRG) * ((dblRefrigerantMassFlowRate) / 100) ^ (-0.8), "0.0000")
+                        Tsg = Format((dblPowerTemp - CDbl(tmpAmbient)) * ((dblRefrigerantMassFlowRate) / 100) ^ (-0.8), "0.0000")
+                        PressureRatio = Format(dblCondPressure / dblEvapPressure, "0.0000")
+                        TempDrop = a0 + a1 * Tsd ^ 2 + a2 * Tsg ^ 2 + a3 * PressureRatio ^ 2 + a4 * Tsd * Tsg + a5 * Tsd * PressureRatio + a6 * Tsg * PressureRatio + a7 * Tsd + a8 * Tsg + a9 * PressureRatio
+                        strDischargeTemp = CStr(CInt(dblPowerTemp - TempDrop))
                     Else
                         Dim OR_ As Double = Format((dblRefrigerantMassFlowRate) ^ (-0.8) / pr, "0.000")
                         Dim dTdis As Double = Format(dblPowerTemp - CDbl(tmpAmbient), "0.0")

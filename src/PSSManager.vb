@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Diagnostics
-Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
 
 ''' <summary>

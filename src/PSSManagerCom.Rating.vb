@@ -14,7 +14,7 @@ Partial Public Class PSSManagerCom
 
             Dim dt As DataTable
             Dim sql As String
-            Dim Temp, Temp1, Error_Message, strConn, strConnE As String
+            Dim Temp, Temp1, strConn, strConnE As String
             Dim Row As DataRow
             Dim col As DataColumn
             Dim coeff As String
@@ -24,7 +24,6 @@ Partial Public Class PSSManagerCom
             Dim ResultsLines(), StrResults, strWorkingDir As String
 
             Dim strOutputText_All As String
-            Dim OutputItem() As String
             Dim UCDischargeTemp, UCActualPwrFlip As String
             Dim Heating, WaterCooled, TotalCapacity, COP, EER As String
             Dim Discharge, Displacement, Quantity, Unloaders, Amp, LRA, MCC As String
@@ -75,7 +74,6 @@ Partial Public Class PSSManagerCom
                     EconSettings = "Const Liq"
                 End If
 
-                strWorkingDir = ""
                 strWorkingDir = Me.strWorkingDir
 
                 ' If neither install folder exists, strWorkingDir stays empty and the database
@@ -102,7 +100,6 @@ Partial Public Class PSSManagerCom
                 ConnectionStringCPSEC = strConnE
                 dt = New DataTable
                 dtRatingSections = New DataTable
-                Error_Message = ""
 
                 sql = "SELECT DISTINCT CompressorList.FC_RatingRefNo, CompressorList.FC_Model, CompressorList.FC_Refrigerant, CompressorList.FC_Frequency, CompressorList.FC_CFH, CompressorList.Unloader, dbo_Rating.RT_ApprVoltageCodes, dbo_Rating.RT_TestedVolts, dbo_Rating.RT_Phase, dbo_Rating.RT_Subcool, dbo_Rating.RT_Superheat, dbo_Rating.RT_ConstSuperHeat, dbo_Rating.RT_ReturnGasTemp, dbo_Rating.RT_ConstRG, dbo_Rating.RT_MinCond, dbo_Rating.RT_MaxCond, dbo_Rating.RT_MinEvap, dbo_Rating.RT_MaxEvap, dbo_Rating.RT_Ambient, dbo_Rating.RT_DemCool, dbo_Rating.RT_Booster, dbo_Rating.RT_TwoStg, dbo_Rating.RT_TwoStgwSC, dbo_Rating.RT_C0, dbo_Rating.RT_C1, dbo_Rating.RT_C2, dbo_Rating.RT_C3, dbo_Rating.RT_C4, dbo_Rating.RT_C5, dbo_Rating.RT_C6, dbo_Rating.RT_C7, dbo_Rating.RT_C8, dbo_Rating.RT_C9, dbo_Rating.RT_W0, dbo_Rating.RT_W1, dbo_Rating.RT_W2, dbo_Rating.RT_W3, dbo_Rating.RT_W4, dbo_Rating.RT_W5, dbo_Rating.RT_W6, dbo_Rating.RT_W7, dbo_Rating.RT_W8, dbo_Rating.RT_W9, dbo_Rating.RT_A0, dbo_Rating.RT_A1, dbo_Rating.RT_A2, dbo_Rating.RT_A3, dbo_Rating.RT_A4, dbo_Rating.RT_A5, dbo_Rating.RT_A6, dbo_Rating.RT_A7, dbo_Rating.RT_A8, dbo_Rating.RT_A9, dbo_Rating.RT_M0, dbo_Rating.RT_M1, dbo_Rating.RT_M2, dbo_Rating.RT_M3, dbo_Rating.RT_M4, dbo_Rating.RT_M5, dbo_Rating.RT_M6, dbo_Rating.RT_M7, dbo_Rating.RT_M8, dbo_Rating.RT_M9, dbo_Rating.RT_MidDew, dbo_Rating.RT_Accuracy, dbo_Rating.RT_Template, dbo_Rating.RT_UseNewSITEquation, ProductType.Product_Type_Description, PublicationCode.Pub_Code_Description, CompressorList.FC_PubCode, dbo_Rating.RT_Application, dbo_Rating.RT_ProdType,dbo_Rating.RT_RoundingMethod, CompressorList.FC_Application, dbo_Rating.RT_PubPerfNo, IIf([FC_Application] In ('MM','LM','HG','HI','AE','LV','MV','HV','HE') And Left([FC_Model],1)='z' And Mid([FC_Model],3,1)='d','VID',IIf([FC_Application] In ('MM','LM','HG','HI','AE','LV','MV','HV','HE'),'VI','Normal')) AS Type, dbo_Rating.RT_RecordDate, Application.ApplicationDescription, Application.ApplicationAbbreviation, CompressorList.RLA1 AS RLA, CompressorList.HiLRA1 AS LRA, Application.EvapTemp AS EvapTemp,Application.CondTemp AS CondTemp,NominalVoltage, LTrim(RTrim([NominalVoltage])) AS Expr1, IIf([Unloader]>0,IIf([Unloader]=1,'One Bank',IIf([Unloader]=2,'Two Bank','NA')),'NA') AS NoOfUnloaders "
                 sql += ",CompressorList.FC_Family as FCFamily,CompressorList.FC_ProductLine as CompressorFamily,CompressorList.FC_HP as HorsePower,CompressorList.FC_MCC,CompressorList.ZXModel,CompressorList.FC_Tandem as FCTandem,CompressorList.FC_Unloader1 as FCUnloader1,CompressorList.FC_Unloader2 as FCUnloader2 FROM ((CompressorList INNER JOIN (dbo_Rating INNER JOIN ProductType ON dbo_Rating.RT_ProdType = ProductType.Product_Type_ID) ON CompressorList.FC_RatingRefNo = dbo_Rating.RT_RatingRefNo) INNER JOIN PublicationCode ON CompressorList.FC_PubCode = PublicationCode.Pub_code) INNER JOIN Application ON CompressorList.FC_Application = Application.ApplicationCode"
@@ -389,11 +386,10 @@ Partial Public Class PSSManagerCom
 
                 InputData.UseVoltCode = GetUseVoltCode_ByModel(Row("NominalVoltage"))
 
-                Dim RlstCheck As String = SelectedTemplate
                 ' The result starts with a pipe, as the not-found value shows, so element 0 is
                 ' empty. The template is element 1, the refrigerant attribute element 2 and the
                 ' scroll attribute element 3.
-                Dim ModelCheck() As String = RlstCheck.Split("|")
+                Dim ModelCheck() As String = SelectedTemplate.Split("|")
 
                 Temp = ModelCheck(1)
 
@@ -487,7 +483,7 @@ Partial Public Class PSSManagerCom
                 Row = Nothing
 
                 StrResults = ""
-                IsR407C = IIf(InputData.Refrigerant.Contains("407C"), True, False)
+                IsR407C = InputData.Refrigerant.Contains("407C")
                 Dim strCCoeff As String = "|"
 
 
@@ -517,7 +513,6 @@ Partial Public Class PSSManagerCom
                         ' field to a number, so non-numeric text raises an error that the outer
                         ' handler returns.
                         If ResultsLines(2) = 0 And ResultsLines(3) = 0 And ResultsLines(4) = 0 And ResultsLines(5) = 0 And ResultsLines(6) = 0 And ResultsLines(7) = 0 Then
-                            OutputItem = Split(ResultsLines(10), " ", -1, CompareMethod.Text)
                             ' The HG path returns a fixed superheat message, while the other paths
                             ' return the engine's own text.
                             If ResultsLines(10).Contains("Compressor superheat too low") Then
@@ -596,7 +591,6 @@ Partial Public Class PSSManagerCom
                         End If
                         ResultsLines = StrResults.Split("|")
                         If ResultsLines(2) = 0 And ResultsLines(3) = 0 And ResultsLines(4) = 0 And ResultsLines(5) = 0 And ResultsLines(6) = 0 And ResultsLines(7) = 0 Then
-                            OutputItem = Split(ResultsLines(17), " ", -1, CompareMethod.Text)
                             If ResultsLines(17).Contains("Compressor superheat too low") Then
                                 Return ResultsLines(17) & "| | | | | | | | | | | | | | | | | | | | | | | | | | | | "
                             Else
@@ -653,7 +647,6 @@ Partial Public Class PSSManagerCom
                     ' restore lower would make low-temperature D models miss those cases.
                     InputData.ProdType = _PT
                     If ResultsLines(2) = 0 And ResultsLines(3) = 0 And ResultsLines(4) = 0 And ResultsLines(5) = 0 And ResultsLines(6) = 0 And ResultsLines(7) = 0 Then
-                        OutputItem = Split(ResultsLines(10), " ", -1, CompareMethod.Text)
                         If ResultsLines(10).Contains("Compressor superheat too low") Then
                             Return ResultsLines(10) & "| | | | | | | | | | | | | | | | | | | | | | | | | | | | "
                         Else
